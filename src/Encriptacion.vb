@@ -8,7 +8,7 @@ Module Encriptacion
     ''' </summary>
     Public Function Encriptar(ByVal Input As String) As String
         Dim IV() As Byte = ASCIIEncoding.ASCII.GetBytes("<ENC_IV>")
-        Dim Key() As Byte = Convert.FromBase64String("<ENCRYPTION_KEY_BASE64>")
+        Dim Key() As Byte = Convert.FromBase64String("iXDDGY+WbVcGrslKv4JPP07S2DZHCZ/n")
         Dim PlainData() As Byte = UTF8Encoding.UTF8.GetBytes(Input)
 
         Dim TripleDes As New TripleDESCryptoServiceProvider()
@@ -28,7 +28,7 @@ Module Encriptacion
         Try
 
             Dim IV() As Byte = ASCIIEncoding.ASCII.GetBytes("<ENC_IV>")
-            Dim Key() As Byte = Convert.FromBase64String("<ENCRYPTION_KEY_BASE64>")
+            Dim Key() As Byte = Convert.FromBase64String("iXDDGY+WbVcGrslKv4JPP07S2DZHCZ/n")
 
             Dim CipherData() As Byte = Convert.FromBase64String(Input)
 
