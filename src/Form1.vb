@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Formulario de inicio: toma la conexión activa, actualiza la instalación si la versión guardada
-''' es anterior y abre la ventana principal. Queda oculto hasta que Form5 lo cierra.
+''' es anterior y abre la ventana principal; al cerrarse esta, termina.
 ''' </summary>
 Public Class Form1
 
@@ -10,7 +10,6 @@ Public Class Form1
         End With
         Me.Refresh()
 
-        Instalacion.CrearDirectorios()
         If Conex.CadConexDLL() = "" Then
             ' Sin conexión guardada se pide una; si al cerrar Form2 sigue sin haberla, termina.
             Form2.ShowDialog()
@@ -28,7 +27,8 @@ Public Class Form1
         End If
 
         Me.Hide()
-        Form5.Show()
+        Form5.ShowDialog()
+        Me.Close()
     End Sub
 
 End Class

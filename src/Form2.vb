@@ -23,6 +23,7 @@ Public Class Form2
         ConxSQL = "Data Source=" & TextBox1.Text & "; initial catalog = " & TextBox2.Text & "; user id =" & TextBox3.Text & "; password =" & TextBox4.Text
         If Conex.Conexion() Then
             cnn.Close()
+            Instalacion.CrearDirectorios()
             Instalacion.Programar(ProgressBar1, Label1, Panel1)
             If Conex.CadConexDLL() <> "" Then Me.Close()
         End If

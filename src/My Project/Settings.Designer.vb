@@ -161,7 +161,7 @@ Namespace My
         End Property
 
         <Global.System.Configuration.UserScopedSettingAttribute(),
-         Global.System.Configuration.DefaultSettingValueAttribute("")>
+         Global.System.Configuration.DefaultSettingValueAttribute("Ftpm.1234")>
         Public Property ClaveSOLDANEX() As String
             Get
                 Return CType(Me("ClaveSOLDANEX"), String)
