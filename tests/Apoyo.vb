@@ -34,7 +34,10 @@ Module Apoyo
         Dim Carpeta As String = Path.Combine(Path.GetTempPath(), "ftpmall-prueba-" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Carpeta)
         Directory.SetCurrentDirectory(Carpeta)
-        FTPMall.My.MySettings.Default.Reset()
+        ' Sin ajustes de usuario guardados, como en una instalación nueva.
+        Dim Ajustes As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "FTPMall")
+        If Directory.Exists(Ajustes) Then Directory.Delete(Ajustes, True)
+        FTPMall.My.MySettings.Default.Reload()
         Conex.ConxSQL = ""
         Conex.IdVersion = "1.0.0"
         Mensajes.Clear()

@@ -28,15 +28,12 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("")>
-        Public Property Serial() As String
+        Public ReadOnly Property Serial() As String
             Get
                 Return CType(Me("Serial"), String)
             End Get
-            Set
-                Me("Serial") = Value
-            End Set
         End Property
 
         <Global.System.Configuration.UserScopedSettingAttribute(),
@@ -94,92 +91,68 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("server=127.0.0.1;port=3306;database=nube;user id=nube;password=nube")>
-        Public Property ConexNube() As String
+        Public ReadOnly Property ConexNube() As String
             Get
                 Return CType(Me("ConexNube"), String)
             End Get
-            Set
-                Me("ConexNube") = Value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1")>
-        Public Property CorreoHost() As String
+        Public ReadOnly Property CorreoHost() As String
             Get
                 Return CType(Me("CorreoHost"), String)
             End Get
-            Set
-                Me("CorreoHost") = Value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("2525")>
-        Public Property CorreoPuerto() As String
+        Public ReadOnly Property CorreoPuerto() As String
             Get
                 Return CType(Me("CorreoPuerto"), String)
             End Get
-            Set
-                Me("CorreoPuerto") = Value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("instalaciones@localhost")>
-        Public Property CorreoEmail() As String
+        Public ReadOnly Property CorreoEmail() As String
             Get
                 Return CType(Me("CorreoEmail"), String)
             End Get
-            Set
-                Me("CorreoEmail") = Value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("")>
-        Public Property CorreoPassword() As String
+        Public ReadOnly Property CorreoPassword() As String
             Get
                 Return CType(Me("CorreoPassword"), String)
             End Get
-            Set
-                Me("CorreoPassword") = Value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("Instalación FTPMall")>
-        Public Property CorreoTitulo() As String
+        Public ReadOnly Property CorreoTitulo() As String
             Get
                 Return CType(Me("CorreoTitulo"), String)
             End Get
-            Set
-                Me("CorreoTitulo") = Value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("Ftpm.1234")>
-        Public Property ClaveSOLDANEX() As String
+        Public ReadOnly Property ClaveSOLDANEX() As String
             Get
                 Return CType(Me("ClaveSOLDANEX"), String)
             End Get
-            Set
-                Me("ClaveSOLDANEX") = Value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("")>
-        Public Property ApiKeySaint() As String
+        Public ReadOnly Property ApiKeySaint() As String
             Get
                 Return CType(Me("ApiKeySaint"), String)
             End Get
-            Set
-                Me("ApiKeySaint") = Value
-            End Set
         End Property
     End Class
 End Namespace
