@@ -57,6 +57,27 @@ Public Class InstalacionTests
     End Sub
 
     <Fact>
+    Public Sub Form2MuestraLaConexionActivaYRenombraLaEmpresa()
+        Apoyo.Empezar()
+        InstalarDesdeForm2("Tienda Centro")
+        Mensajes.Clear()
+        Dim F2 As Form2 = Formas.Form2
+        Dim Mostrado As String = Nothing
+        Apoyo.Dialogo(F2, Sub()
+                              Mostrado = F2.TextBox1.Text & "|" & F2.TextBox2.Text & "|" & F2.TextBox5.Text
+                              Assert.False(F2.TextBox5.Modified)
+                              F2.TextBox5.Text = "Tienda Este"
+                              F2.TextBox5.Modified = True
+                              F2.Button1.PerformClick()
+                          End Sub)
+        Assert.Equal(Servidor & "|" & Empresa & "|Tienda Centro", Mostrado)
+        Dim Guardadas = Conex.MostrarConexionesAPP()
+        Assert.Equal(1, Guardadas.Rows.Count)
+        Assert.Equal("Tienda Este", Guardadas.Rows(0)("Descrip"))
+        Assert.Equal("Tienda Este", FTPMall.My.MySettings.Default.EmpAct)
+    End Sub
+
+    <Fact>
     Public Sub Form3ListaActivaYEliminaConexiones()
         Apoyo.Empezar()
         InstalarDesdeForm2("Tienda Centro")

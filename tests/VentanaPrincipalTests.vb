@@ -99,6 +99,24 @@ Public Class VentanaPrincipalTests
     End Sub
 
     <Fact>
+    Public Sub UnaOperacionYaGuardadaNoSeGuardaDosVeces()
+        Dim F5 = AbrirForm5()
+        Try
+            ConexFTP.InsertarConf_FTP("ftp://127.0.0.1:2121", "mall", "mall", "ventas")
+            F5.FiltrarVistas()
+            F5.Activar()
+            Dim Guardar = Function() Ventas.InsertarRegistrosFTP("2612160101", F5.GridVentas, F5.ProgressBar1, F5.Label7, F5.Label6, F5.Label8, F5.Btn1, F5.Btn2)
+            Assert.Equal("", Guardar())
+            Dim Filas = Consultar("SELECT * FROM EMPRESA.FTPMVentas").Rows.Count
+            Assert.Equal(F5.GridVentas.Rows.Count, Filas)
+            Assert.StartsWith("Error al enviar registros", Guardar())
+            Assert.Equal(Filas, Consultar("SELECT * FROM EMPRESA.FTPMVentas").Rows.Count)
+        Finally
+            F5.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Form6FiltraLosCorrelativosQueListaForm5()
         Dim F5 = AbrirForm5()
         Try
