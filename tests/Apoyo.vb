@@ -47,50 +47,52 @@ Module Apoyo
                             "VIEW VW_ADM_TotalArticulos_SOLDANEX_FTP", "TABLE DMXPARAM", "TABLE FTPMConf", "TABLE FTPMVentas"}
             EjecutarMaria("DROP " & Objeto.Replace(" ", " IF EXISTS EMPRESA."))
         Next
-        EjecutarMaria("DELETE FROM nube.DMXCLIENTENUBE", True)
-        EjecutarMaria("DELETE FROM nube.DMXREGCONEXNUBE", True)
+        EjecutarMaria("DELETE FROM nube.DMXCLIENTENUBE")
+        EjecutarMaria("DELETE FROM nube.DMXREGCONEXNUBE")
         Reloj = New Timer With {.Interval = 150}
         Reloj.Start()
     End Sub
 
     ''' <summary>Cadena de conexión tal como la arma Form2.</summary>
-    Public Function CadenaSQL(Optional BaseDatos As String = Empresa) As String
-        Return "Data Source=" & Servidor & "; initial catalog = " & BaseDatos & "; user id =" & UsuarioSQL & "; password =" & ClaveSQL
+    Public Function CadenaSQL() As String
+        Return "Data Source=" & Servidor & "; initial catalog = " & Empresa & "; user id =" & UsuarioSQL & "; password =" & ClaveSQL
     End Function
 
     ''' <summary>Llena Form2 como lo haría el usuario y pulsa Aceptar.</summary>
     Public Sub InstalarDesdeForm2(Optional Nombre As String = "Tienda Centro")
-        AlAbrir = Sub(f)
-                      If TypeOf f Is Form2 AndAlso f.Tag Is Nothing Then
-                          f.Tag = "lleno"
-                          Dim F2 = DirectCast(f, Form2)
-                          F2.TextBox1.Text = Servidor
-                          F2.TextBox2.Text = Empresa
-                          F2.TextBox3.Text = UsuarioSQL
-                          F2.TextBox4.Text = ClaveSQL
-                          F2.TextBox5.Text = Nombre
-                          F2.ComboBox1.Text = "Venezuela"
-                          F2.Button1.PerformClick()
-                          If f.Visible Then f.Close()
-                      End If
-                  End Sub
-        Formas.Form2.ShowDialog()
-        Formas.Form2.Close()
-        AlAbrir = Nothing
+        Dim F2 As Form2 = Formas.Form2
+        Dialogo(F2, Sub()
+                        F2.TextBox1.Text = Servidor
+                        F2.TextBox2.Text = Empresa
+                        F2.TextBox3.Text = UsuarioSQL
+                        F2.TextBox4.Text = ClaveSQL
+                        F2.TextBox5.Text = Nombre
+                        F2.ComboBox1.Text = "Venezuela"
+                        F2.Button1.PerformClick()
+                    End Sub)
     End Sub
 
-    ''' <summary>Abre el formulario como diálogo y corre la acción cuando ya está en pantalla.</summary>
+    ''' <summary>
+    ''' Abre el formulario como diálogo y corre la acción cuando ya está en pantalla; lo que la
+    ''' acción lance (una aserción fallida) se relanza aquí.
+    ''' </summary>
     Public Sub Dialogo(Formulario As Form, Accion As Action)
+        Dim Falla As Exception = Nothing
         AlAbrir = Sub(f)
                       If f Is Formulario AndAlso f.Tag Is Nothing Then
                           f.Tag = "hecho"
-                          Accion()
+                          Try
+                              Accion()
+                          Catch ex As Exception
+                              Falla = ex
+                          End Try
                           If f.Visible Then f.Close()
                       End If
                   End Sub
         Formulario.ShowDialog()
         Formulario.Close()
         AlAbrir = Nothing
+        If Falla IsNot Nothing Then Throw Falla
     End Sub
 
     Private Sub Reloj_Tick(sender As Object, e As EventArgs) Handles Reloj.Tick
@@ -112,18 +114,15 @@ Module Apoyo
         Next
     End Sub
 
-    Public Function Conectar(Optional Cadena As String = Nothing) As MySqlConnection
-        Dim c As New MySqlConnection(If(Cadena, "server=127.0.0.1;port=3306;user id=sa;password=Clave.Sa1;SslMode=None"))
+    Public Function Conectar() As MySqlConnection
+        Dim c As New MySqlConnection("server=127.0.0.1;port=3306;user id=sa;password=Clave.Sa1;SslMode=None")
         c.Open()
         Return c
     End Function
 
-    Public Sub EjecutarMaria(Sql As String, Optional IgnorarError As Boolean = False)
+    Public Sub EjecutarMaria(Sql As String)
         Using c = Conectar(), cmd As New MySqlCommand(Sql, c)
-            Try
-                cmd.ExecuteNonQuery()
-            Catch ex As MySqlException When IgnorarError
-            End Try
+            cmd.ExecuteNonQuery()
         End Using
     End Sub
 
