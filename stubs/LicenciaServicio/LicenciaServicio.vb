@@ -52,8 +52,6 @@ Module LicenciaServicio
         Dim Sobre As New XElement(Soap + "Envelope", New XAttribute(XNamespace.Xmlns + "s", Soap), New XElement(Soap + "Body", Cuerpo))
         Dim Bytes() As Byte = Text.Encoding.UTF8.GetBytes(Sobre.ToString(SaveOptions.DisableFormatting))
         Ctx.Response.StatusCode = Estado
-        ' Each answer closes its connection, so a client never reuses one that is being closed.
-        Ctx.Response.KeepAlive = False
         Ctx.Response.ContentType = "text/xml; charset=utf-8"
         Ctx.Response.ContentLength64 = Bytes.Length
         Ctx.Response.OutputStream.Write(Bytes, 0, Bytes.Length)
