@@ -16,6 +16,16 @@ Public Class VentanaPrincipalTests
         Return F5
     End Function
 
+    ''' <summary>
+    ''' Guarda los datos FTP con esa clave, recarga la grilla (NUMSERIE sale de FTPMConf) y pasa
+    ''' detrás de la verificación de licencia con Activar.
+    ''' </summary>
+    Private Sub PrepararSubida(F5 As Form5, ClaveFTP As String)
+        ConexFTP.InsertarConf_FTP("ftp://127.0.0.1:2121", "mall", ClaveFTP, "ventas")
+        F5.FiltrarVistas()
+        F5.Activar()
+    End Sub
+
     Private Function Total(Grid As DataGridView) As Decimal
         Return Grid.Rows.Cast(Of DataGridViewRow).Sum(Function(r) CDec(r.Cells("TOTALNETO").Value))
     End Function
@@ -54,9 +64,7 @@ Public Class VentanaPrincipalTests
     Public Sub SubirInformacionGuardaEscribeYEnviaPorFTP()
         Dim F5 = AbrirForm5()
         Try
-            ConexFTP.InsertarConf_FTP("ftp://127.0.0.1:2121", "mall", "mall", "ventas")
-            F5.FiltrarVistas()
-            F5.Activar()
+            PrepararSubida(F5, "mall")
             Mensajes.Clear()
             Dim Filas = F5.GridVentas.Rows.Count
             Dim Antes = Directory.GetFiles("/tmp/ftpmall/ftp/ventas").Length
@@ -83,9 +91,7 @@ Public Class VentanaPrincipalTests
     Public Sub SubidaConClaveFTPErradaAvisaYBorraLasFilas()
         Dim F5 = AbrirForm5()
         Try
-            ConexFTP.InsertarConf_FTP("ftp://127.0.0.1:2121", "mall", "errada", "ventas")
-            F5.FiltrarVistas()
-            F5.Activar()
+            PrepararSubida(F5, "errada")
             Dim Filas = F5.GridVentas.Rows.Count
             F5.Button1.PerformClick()
             Assert.Contains(Mensajes, Function(m) m.Contains("Error al subir Registros a la nube"))
@@ -102,9 +108,7 @@ Public Class VentanaPrincipalTests
     Public Sub UnaOperacionYaGuardadaNoSeGuardaDosVeces()
         Dim F5 = AbrirForm5()
         Try
-            ConexFTP.InsertarConf_FTP("ftp://127.0.0.1:2121", "mall", "mall", "ventas")
-            F5.FiltrarVistas()
-            F5.Activar()
+            PrepararSubida(F5, "mall")
             Dim Guardar = Function() Ventas.InsertarRegistrosFTP("2612160101", F5.GridVentas, F5.ProgressBar1, F5.Label7, F5.Label6, F5.Label8, F5.Btn1, F5.Btn2)
             Assert.Equal("", Guardar())
             Dim Filas = Consultar("SELECT * FROM EMPRESA.FTPMVentas").Rows.Count
