@@ -143,12 +143,13 @@ Module ConexNube
     ''' </summary>
     Public Sub InsertarRegConexNube()
         Dim IP As String = If(MiIp(), "")
+        Dim Licen As String = If(VerCampoSaconf("NroSerial"), "")
         ConexMysql()
         Try
             CmdMysql = New MySqlCommand("INSERT INTO DMXREGCONEXNUBE (LicenSaint,SeriProd,Estacion,IP,IdVersion,FechaReg)
                       VALUES (@Licen,@Serial,@Estacion,@IP,@Version,NOW())
                       ON DUPLICATE KEY UPDATE IP=@IP, IdVersion=@Version, FechaReg=NOW()", cnnMysql)
-            CmdMysql.Parameters.AddWithValue("@Licen", If(My.Settings.LicenSaintClient, ""))
+            CmdMysql.Parameters.AddWithValue("@Licen", Licen)
             CmdMysql.Parameters.AddWithValue("@Serial", If(My.Settings.Serial, ""))
             CmdMysql.Parameters.AddWithValue("@Estacion", If(Conex.Estacion, ""))
             CmdMysql.Parameters.AddWithValue("@IP", IP)

@@ -34,7 +34,11 @@ Public Class InstalacionTests
         Dim Licen = FTPMall.My.MySettings.Default.LicenSaintClient
         Assert.NotEqual("", Licen)
         Assert.Equal(1, Consultar("SELECT * FROM nube.DMXCLIENTENUBE WHERE LicenSaint='" & Licen & "'").Rows.Count)
-        Assert.Equal(Conex.Estacion, Consultar("SELECT Estacion FROM nube.DMXREGCONEXNUBE").Rows(0)(0))
+        ' Una sola fila de la estación, con la licencia de SACONF desde la primera instalación.
+        Dim Registro = Consultar("SELECT Estacion, LicenSaint FROM nube.DMXREGCONEXNUBE")
+        Assert.Equal(1, Registro.Rows.Count)
+        Assert.Equal(Conex.Estacion, Registro.Rows(0)("Estacion"))
+        Assert.Equal(Consultar("SELECT NroSerial FROM EMPRESA.SACONF").Rows(0)(0), Registro.Rows(0)("LicenSaint"))
         ' El último correo recibido lleva la licencia y la estación; su cuerpo viene en base64.
         Dim Correo = File.ReadAllText("/tmp/ftpmall/correo.log").Split({"X-Peer:"}, StringSplitOptions.None).Last
         Dim Cuerpo = Correo.Substring(Correo.IndexOf(vbLf & vbLf)).Split({"------------ END"}, StringSplitOptions.None)(0)
