@@ -26,7 +26,7 @@ Module Conex
     Public Dir_ConexApp As String = Directorio & "\ConexApp.dll"
     ''' <summary>
     ''' Keeps at most the first 10 characters of the computer name. This value is the station key in
-    ''' FTPMInstal and is compared with the server's machine name.
+    ''' FTPMInstal and is compared with the server's machine name, cut the same way.
     ''' </summary>
     Public Estacion As String = Trim(Mid(My.Computer.Name, 1, 10))
 
@@ -168,7 +168,7 @@ MERGE DMXPARAM
                     colStatus = CadConexStatus.Columns.IndexOf(dc)
                 End If
             Next
-            Dim ArregloStatus() As DataRow = CadConexStatus.Select("CadConex='" & Cadena & "' AND App='FTPMALL'")
+            Dim ArregloStatus() As DataRow = CadConexStatus.Select("CadConex='" & Replace(Cadena, "'", "''") & "' AND App='FTPMALL'")
             For Each fila As DataRow In ArregloStatus
                 fila.SetField(Of String)(colStatus, "1")
             Next
@@ -235,7 +235,8 @@ MERGE DMXPARAM
     ''' <summary>
     ''' Writes the header line, then one line per row, every cell encrypted and joined by "|". No
     ''' newline follows the last row, because MostrarConexiones would read a trailing newline as an
-    ''' extra empty row. A table with no rows writes nothing and leaves the file as it was.
+    ''' extra empty row. A table with no rows writes the header alone, as CrearDirectorioConexiones
+    ''' does.
     ''' </summary>
     Public Sub GuardarTablaEnTxT(ByRef DataTable As DataTable)
         Try
@@ -270,6 +271,8 @@ MERGE DMXPARAM
                     sw.Write(Encriptacion.Encriptar(DataTable.Rows(DataTable.Rows.Count - 1)(DataTable.Columns.Count - 1).ToString()))
 
                 End Using
+            Else
+                File.WriteAllText(Dir_ConexApp, String.Join("|", DataTable.Columns.Cast(Of DataColumn).Select(Function(c) Encriptacion.Encriptar(c.ColumnName))))
             End If
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error al guardar Tabla en TxT_Conex", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -377,7 +380,7 @@ MERGE DMXPARAM
 
     Public Function MostrarConeXActiva(ByVal Cadena_F As String) As DataTable
         Try
-            Return New DataView(MostrarConexiones, "CadConex ='" & Cadena_F & "' AND App='FTPMALL'", Nothing, DataViewRowState.CurrentRows).ToTable
+            Return New DataView(MostrarConexiones, "CadConex ='" & Replace(Cadena_F, "'", "''") & "' AND App='FTPMALL'", Nothing, DataViewRowState.CurrentRows).ToTable
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error al mostrar conexión activa", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return Nothing
@@ -404,7 +407,7 @@ MERGE DMXPARAM
             Next
             ' Renames every FTPMALL row for the same instance and database, whatever its user or
             ' password.
-            Dim ArregloDescrip() As DataRow = CadConexNomEmp.Select("DesIstan='" & Form2.TextBox1.Text & "' AND DesBD='" & Form2.TextBox2.Text & "' AND App='FTPMALL'")
+            Dim ArregloDescrip() As DataRow = CadConexNomEmp.Select("DesIstan='" & Replace(Form2.TextBox1.Text, "'", "''") & "' AND DesBD='" & Replace(Form2.TextBox2.Text, "'", "''") & "' AND App='FTPMALL'")
             For Each j As DataRow In ArregloDescrip
                 j.SetField(Of String)(colDescrip, Form2.TextBox5.Text)
             Next
@@ -426,7 +429,7 @@ MERGE DMXPARAM
                     If Form3.Conexiones.Rows(i).Selected = True Then
                         Cadena = Convert.ToString(Form3.Conexiones.Rows(i).Cells("CadConex").Value)
                         Dim tabla As DataTable = MostrarConexiones()
-                        Dim arrayBorrar() As DataRow = tabla.Select("CadConex ='" & Cadena & "' AND App='FTPMALL'")
+                        Dim arrayBorrar() As DataRow = tabla.Select("CadConex ='" & Replace(Cadena, "'", "''") & "' AND App='FTPMALL'")
                         For Each borrado As DataRow In arrayBorrar
                             tabla.Rows.Remove(borrado)
                         Next
@@ -492,7 +495,7 @@ MERGE DMXPARAM
 
     ''' <summary>
     ''' Registers this workstation in FTPMInstal, keyed on Estacion. EsServidor is 1 only when the
-    ''' station name equals the SQL Server machine name. A new row starts with Estatus 0, and later
+    ''' station name equals the SQL Server machine name cut to 10 characters like Estacion. A new row starts with Estatus 0, and later
     ''' registrations of the same station set it to 1 and refresh IP.
     ''' </summary>
     Public Sub InsertarRegInstal()
@@ -521,7 +524,7 @@ MERGE DMXPARAM
 
         Dim comando As New SqlCommand(query, cnn)
         comando.Parameters.AddWithValue("@Estacion", If(Estacion, ""))
-        comando.Parameters.AddWithValue("@NombSQL", If(NombSQL, ""))
+        comando.Parameters.AddWithValue("@NombSQL", Trim(Mid(If(NombSQL, ""), 1, 10)))
         comando.Parameters.AddWithValue("@IP", If(MiIp(), ""))
 
         Try
@@ -553,6 +556,10 @@ MERGE DMXPARAM
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error mostrando SACONF", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return Nothing
+        Finally
+            If cnn.State = ConnectionState.Open Then
+                cnn.Close()
+            End If
         End Try
     End Function
 
@@ -611,6 +618,10 @@ MERGE DMXPARAM
         Catch ex As Exception
             MsgBox("Error al mostrar regiones de SACONF", vbInformation, "Alerta de comando")
             Return Nothing
+        Finally
+            If cnn.State = ConnectionState.Open Then
+                cnn.Close()
+            End If
         End Try
     End Function
 
@@ -647,6 +658,10 @@ MERGE DMXPARAM
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error al ejecutar Query Mostrar DMXPARAM", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return Nothing
+        Finally
+            If cnn.State = ConnectionState.Open Then
+                cnn.Close()
+            End If
         End Try
     End Function
 
@@ -664,11 +679,15 @@ MERGE DMXPARAM
             If dr.Read() Then
                 Dim bytes() As Byte = dr("Imagen")
                 Using ms As New IO.MemoryStream(bytes)
-                    ImagEmp = Image.FromStream(ms)
+                    ImagEmp = New Bitmap(Image.FromStream(ms))
                 End Using
             End If
         Catch ex As Exception
             ImagEmp = Nothing
+        Finally
+            If cnn.State = ConnectionState.Open Then
+                cnn.Close()
+            End If
         End Try
     End Sub
 
@@ -704,6 +723,10 @@ MERGE DMXPARAM
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error al Mostrar estaciones", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return Nothing
+        Finally
+            If cnn.State = ConnectionState.Open Then
+                cnn.Close()
+            End If
         End Try
     End Function
 
@@ -748,6 +771,7 @@ MERGE DMXPARAM
                     Else
                         Cadena_F = Nothing
                     End If
+                    cnnTest.Close()
 
                 End If
             Else

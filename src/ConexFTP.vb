@@ -62,9 +62,8 @@ SET IDENTITY_INSERT FTPMConf OFF"
         ' Arguments that are Nothing are stored as empty strings rather than NULL.
         InsertarConf_Command.Parameters.AddWithValue("@FtpServ", If(FtpServ_F, ""))
         InsertarConf_Command.Parameters.AddWithValue("@FtpUser", If(FtpUser_F, ""))
-        ' The password is stored in encrypted form. The empty-string fallback only applies when
-        ' Encriptar returns Nothing.
-        InsertarConf_Command.Parameters.AddWithValue("@FtpPass", If(Encriptacion.Encriptar(FtpPass_F), ""))
+        ' The password is stored in encrypted form; a password that is Nothing is encrypted as "".
+        InsertarConf_Command.Parameters.AddWithValue("@FtpPass", If(Encriptacion.Encriptar(If(FtpPass_F, "")), ""))
         InsertarConf_Command.Parameters.AddWithValue("@FtpCarp", If(FtpCarp_F, ""))
         Try
             InsertarConf_Command.ExecuteNonQuery()
@@ -102,6 +101,10 @@ SET IDENTITY_INSERT FTPMConf OFF"
             MessageBox.Show(ex.Message, "Error al mostrar FTPMConf",
             MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return Nothing
+        Finally
+            If cnn.State = ConnectionState.Open Then
+                cnn.Close()
+            End If
         End Try
     End Function
 
@@ -141,22 +144,22 @@ SET IDENTITY_INSERT FTPMConf OFF"
             request_carp.Proxy = Nothing
 
             'Verificar la directorios conexion y carpeta
-            Dim response As FtpWebResponse = request_conf.GetResponse()
-            Dim sr As StreamReader = New StreamReader(response.GetResponseStream())
-            While sr.Peek <> -1
-                ' The name is taken as the last space-separated token of each listing line, so a
-                ' folder name containing spaces never matches.
-                Dim ln() As String = sr.ReadLine().Split(" ")
-                Dim CarpetaFTP As String = ln(ln.GetUpperBound(0))
-                ' The comparison is case-sensitive, which is why the error message asks the user
-                ' to check capitalisation.
-                If (CarpetaFTP <> "." And CarpetaFTP <> ".." AndAlso CarpetaFTP = Carpeta) Then
-                    Estatus = 1
-                    Exit While
+            Using response As FtpWebResponse = request_conf.GetResponse()
+                Dim sr As StreamReader = New StreamReader(response.GetResponseStream())
+                While Not sr.EndOfStream
+                    ' The name is taken as the last space-separated token of each listing line, so a
+                    ' folder name containing spaces never matches.
+                    Dim ln() As String = sr.ReadLine().Split(" ")
+                    Dim CarpetaFTP As String = ln(ln.GetUpperBound(0))
+                    ' The comparison is case-sensitive, which is why the error message asks the user
+                    ' to check capitalisation.
+                    If (CarpetaFTP <> "." And CarpetaFTP <> ".." AndAlso CarpetaFTP = Carpeta) Then
+                        Estatus = 1
+                        Exit While
 
-                End If
-            End While
-            response.Close()
+                    End If
+                End While
+            End Using
 
             If Estatus = 1 Then
 

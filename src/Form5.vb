@@ -186,7 +186,8 @@ Public Class Form5
     Private Sub Crear_Txt_Ventas(ByVal DGV As DataGridView, ByVal Ruta As String, ByVal Progresbar As ProgressBar, ByVal Texto1 As Label, ByVal Texto2 As Label, ByVal Texto3 As Label, ByVal Boton1 As Button, ByVal Boton2 As Button)
 
         ' The writer is opened before the Try, so a bad path throws to the caller. Errors after
-        ' this point are reported here and the file is still closed below.
+        ' this point are reported here and the partial file is deleted, so the caller finds no
+        ' file to upload.
         Dim objWriter As New System.IO.StreamWriter(Ruta)
         Dim Contador As Integer = GridVentas.RowCount
         Progresbar.Maximum = Contador
@@ -239,6 +240,8 @@ Public Class Form5
             Texto3.Text = "Error en archivo TXT"
             Boton1.Visible = False
             Boton2.Visible = True
+            objWriter.Close()
+            File.Delete(Ruta)
         End Try
         objWriter.Close()
 
@@ -252,9 +255,9 @@ Public Class Form5
 
         If GridVentas.RowCount > 0 Then
 
-            ' Hour, minute and second are not zero-padded, so the length varies. For example,
-            ' 9:05:03 ends in "953".
-            Dim HoraVenta As String = Format(Now, "yyMMddHms")
+            ' Hour, minute and second are zero-padded, so sends at different times never share the
+            ' key. For example, 9:05:03 ends in "090503".
+            Dim HoraVenta As String = Format(Now, "yyMMddHHmmss")
             Dim NameTXT As String = "Ventas" & Format(Now, "ddMMyyHHmmss") & ".txt"
             Dim Ruta As String = "C:\SOLDANEX\REG_FTPMALL\"
             Dim RutaTXT As String = Ruta & NameTXT
@@ -373,23 +376,23 @@ Public Class Form5
             Texto1.Refresh()
             ' The connection and login happen here, so a wrong server or wrong credentials usually
             ' fail on this line.
-            Dim Request As Stream = RequestFTP.GetRequestStream
-            Progresbar.Value = 80
-            porcientoBar = CLng(Progresbar.Value * 100 / Progresbar.Maximum)
-            Texto2.Text = porcientoBar & "%  Completado"
-            Texto1.Text = "Escribiendo en archivo FTP"
-            Texto2.Refresh()
-            Texto1.Refresh()
-            Request.Write(archivo, 0, archivo.Length)
-            Progresbar.Value = 100
-            porcientoBar = CLng(Progresbar.Value * 100 / Progresbar.Maximum)
-            Texto2.Text = porcientoBar & "%  Completado"
-            Texto1.Text = "Cerrando archivo FTP en servidor"
-            Texto2.Refresh()
-            Texto1.Refresh()
-            'Cerramos los streams de subida del archivo
-            Request.Close()
-            Request.Dispose()
+            Using Request As Stream = RequestFTP.GetRequestStream
+                Progresbar.Value = 80
+                porcientoBar = CLng(Progresbar.Value * 100 / Progresbar.Maximum)
+                Texto2.Text = porcientoBar & "%  Completado"
+                Texto1.Text = "Escribiendo en archivo FTP"
+                Texto2.Refresh()
+                Texto1.Refresh()
+                Request.Write(archivo, 0, archivo.Length)
+                Progresbar.Value = 100
+                porcientoBar = CLng(Progresbar.Value * 100 / Progresbar.Maximum)
+                Texto2.Text = porcientoBar & "%  Completado"
+                Texto1.Text = "Cerrando archivo FTP en servidor"
+                Texto2.Refresh()
+                Texto1.Refresh()
+                'Cerramos los streams de subida del archivo
+                Request.Close()
+            End Using
             Resultado = ""
         Catch ex As Exception
             Texto3.Text = "Error en archivo FTP"

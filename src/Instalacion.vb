@@ -193,11 +193,10 @@ Module Instalacion
                             End If
                         End If
                     Next
-                    ' Only the first three digits are compared. With version 125,
-                    ' "FtpMall_V_1.2.3" gives 123 and is deleted, while the current
-                    ' "FtpMall_V_1.2.5" gives 125 and is kept. A matching folder with no digits
-                    ' makes CInt fail and ends the loop.
-                    If (CInt(Mid(VersionAnt, 1, 3)) < Version) Then
+                    ' All the digits are compared. With version 1210, "FtpMall_V_1.2.9" gives 129
+                    ' and is deleted, while the current "FtpMall_V_1.2.10" gives 1210 and is kept.
+                    ' A matching folder with no digits makes CInt fail and ends the loop.
+                    If (CInt(VersionAnt) < Version) Then
                         My.Computer.FileSystem.DeleteDirectory(foundFolder, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     End If
                     ' The digits are reset so the next folder starts empty.

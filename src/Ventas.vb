@@ -85,6 +85,8 @@ ORDER BY UltFechaE")
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error al ejecutar Query Mostrar ventas!", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return Nothing
+        Finally
+            If (cnn.State = ConnectionState.Open) Then cnn.Close()
         End Try
     End Function
     Function VerMaxID() As Integer

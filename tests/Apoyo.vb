@@ -59,13 +59,13 @@ Module Apoyo
     End Function
 
     ''' <summary>Llena Form2 como lo haría el usuario y pulsa Aceptar.</summary>
-    Public Sub InstalarDesdeForm2(Optional Nombre As String = "Tienda Centro")
+    Public Sub InstalarDesdeForm2(Optional Nombre As String = "Tienda Centro", Optional Usuario As String = UsuarioSQL, Optional Clave As String = ClaveSQL)
         Dim F2 As Form2 = Formas.Form2
         Dialogo(F2, Sub()
                         F2.TextBox1.Text = Servidor
                         F2.TextBox2.Text = Empresa
-                        F2.TextBox3.Text = UsuarioSQL
-                        F2.TextBox4.Text = ClaveSQL
+                        F2.TextBox3.Text = Usuario
+                        F2.TextBox4.Text = Clave
                         F2.TextBox5.Text = Nombre
                         F2.ComboBox1.Text = "Venezuela"
                         F2.Button1.PerformClick()

@@ -85,14 +85,22 @@ Public Class InstalacionTests
     Public Sub Form3ListaActivaYEliminaConexiones()
         Apoyo.Empezar()
         InstalarDesdeForm2("Tienda Centro")
-        ' La misma base por otro puerto explícito es otra conexión guardada.
+        ' La misma base por otro puerto explícito, con un usuario cuya clave lleva apóstrofo, es
+        ' otra conexión guardada.
+        EjecutarMaria("CREATE USER IF NOT EXISTS 'tienda'@'127.0.0.1' IDENTIFIED BY 'Cla''ve1'")
+        EjecutarMaria("GRANT ALL PRIVILEGES ON *.* TO 'tienda'@'127.0.0.1'")
         Servidor = "127.0.0.1,1433"
         Try
-            InstalarDesdeForm2("Tienda Norte")
+            InstalarDesdeForm2("Tienda Norte", "tienda", "Cla've1")
         Finally
             Servidor = "127.0.0.1"
         End Try
         Assert.Contains("1433", Conex.ConxSQL)
+        Mensajes.Clear()
+        Dim F2 As Form2 = Formas.Form2
+        Dim Usuario As String = Nothing
+        Apoyo.Dialogo(F2, Sub() Usuario = F2.TextBox3.Text)
+        Assert.Equal("tienda", Usuario)
 
         Dim F3 As Form3 = Formas.Form3
         Apoyo.Dialogo(F3, Sub()
@@ -101,6 +109,11 @@ Public Class InstalacionTests
                               F3.Button1.PerformClick()
                               Assert.Equal(CadenaSQL(), Conex.ConxSQL)
                               Assert.Equal("Tienda Centro", FTPMall.My.MySettings.Default.EmpAct)
+                              F3.Conexiones.CurrentCell = F3.Conexiones.Rows(1).Cells("Descrip")
+                              F3.Button1.PerformClick()
+                              Assert.Contains("Cla've1", Conex.ConxSQL)
+                              F3.Conexiones.CurrentCell = F3.Conexiones.Rows(0).Cells("Descrip")
+                              F3.Button1.PerformClick()
 
                               F3.Conexiones.ClearSelection()
                               F3.Conexiones.Rows(1).Selected = True
@@ -111,6 +124,34 @@ Public Class InstalacionTests
         Assert.Equal(1, Quedan.Rows.Count)
         Assert.Equal("Tienda Centro", Quedan.Rows(0)("Descrip"))
         Assert.Equal("1", Quedan.Rows(0)("Status"))
+
+        ' La última también se elimina.
+        F3 = Formas.Form3
+        Apoyo.Dialogo(F3, Sub()
+                              F3.Conexiones.Rows(0).Selected = True
+                              F3.Button2.PerformClick()
+                          End Sub)
+        Assert.Equal(0, Conex.MostrarConexionesAPP().Rows.Count)
+        Assert.Empty(Mensajes)
+    End Sub
+
+    <Fact>
+    Public Sub LasConsultasDevuelvenLaConexionCompartida()
+        Apoyo.Empezar()
+        InstalarDesdeForm2()
+        Mensajes.Clear()
+        ' Con una sola conexión en el pool, una consulta que no la cierra deja a la siguiente sin
+        ' conexión.
+        Conex.ConxSQL = CadenaSQL() & "; Max Pool Size=1; Connect Timeout=2"
+        Conex.MostrarSaconf()
+        Conex.MostrarRegionesSaconf()
+        Conex.MostrarParamInstal()
+        Conex.MostrarInstal(Conex.Estacion)
+        Conex.MostrarImagenEmpresa()
+        Ventas.MostrarVentas("VW_ADM_VentasXDias_SOLDANEX_FTP", "20210101")
+        ConexFTP.MostrarFTPMConf()
+        Ventas.VerMaxID()
+        Assert.Empty(Mensajes)
     End Sub
 
 End Class

@@ -105,6 +105,27 @@ Public Class VentanaPrincipalTests
     End Sub
 
     <Fact>
+    Public Sub UnaFilaQueFallaAlEscribirElTxtNoSeSubeYBorraLasFilas()
+        Dim F5 = AbrirForm5()
+        Try
+            PrepararSubida(F5, "mall")
+            Dim Antes = Directory.GetFiles("/tmp/ftpmall/ftp/ventas").Length
+            ' Guardadas las filas en FTPMVentas, la última queda sin Id antes de escribir el archivo.
+            AddHandler F5.Label8.TextChanged, Sub()
+                                                  If F5.Label8.Text.EndsWith("guardados en base de datos") Then
+                                                      F5.GridVentas.Rows(F5.GridVentas.Rows.Count - 1).Cells("Id").Value = Nothing
+                                                  End If
+                                              End Sub
+            F5.Button1.PerformClick()
+            Assert.Contains(Mensajes, Function(m) m.StartsWith("Error al crear txt"))
+            Assert.Equal(Antes, Directory.GetFiles("/tmp/ftpmall/ftp/ventas").Length)
+            Assert.Equal(0, Consultar("SELECT * FROM EMPRESA.FTPMVentas").Rows.Count)
+        Finally
+            F5.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub UnaOperacionYaGuardadaNoSeGuardaDosVeces()
         Dim F5 = AbrirForm5()
         Try
