@@ -495,8 +495,9 @@ MERGE DMXPARAM
 
     ''' <summary>
     ''' Registers this workstation in FTPMInstal, keyed on Estacion. EsServidor is 1 only when the
-    ''' station name equals the SQL Server machine name cut to 10 characters like Estacion. A new row starts with Estatus 0, and later
-    ''' registrations of the same station set it to 1 and refresh IP.
+    ''' station name equals the SQL Server machine name, cut to 10 characters like Estacion. A new
+    ''' row starts with Estatus 0, and later registrations of the same station set it to 1 and
+    ''' refresh IP.
     ''' </summary>
     Public Sub InsertarRegInstal()
         Dim NombSQL As String = NombreServSQL()

@@ -193,9 +193,9 @@ Module Instalacion
                             End If
                         End If
                     Next
-                    ' All the digits are compared. With version 1210, "FtpMall_V_1.2.9" gives 129
-                    ' and is deleted, while the current "FtpMall_V_1.2.10" gives 1210 and is kept.
-                    ' A matching folder with no digits makes CInt fail and ends the loop.
+                    ' All the digits are compared. With version 1100 ("1.10.0"), "FtpMall_V_1.9.0"
+                    ' gives 190 and is deleted, while the current "FtpMall_V_1.10.0" gives 1100 and
+                    ' is kept. A matching folder with no digits makes CInt fail and ends the loop.
                     If (CInt(VersionAnt) < Version) Then
                         My.Computer.FileSystem.DeleteDirectory(foundFolder, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     End If
