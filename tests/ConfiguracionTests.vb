@@ -1,4 +1,4 @@
-''' <summary>J6 y J9: la autorización de Form28 y los datos FTP de Form7, como los abre Form5.</summary>
+''' <summary>La autorización de Form28 y los datos FTP de Form7, como los abre Form5.</summary>
 Public Class ConfiguracionTests
 
     Private Sub ConexionFTPDesdeMenu(F5 As Form5)

@@ -1,4 +1,4 @@
-''' <summary>J1 y J10: el arranque por Form1.</summary>
+''' <summary>El arranque por Form1 y la actualización de versión.</summary>
 Public Class InicioTests
 
     <Fact>

@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>J2 y J3: la instalación desde Form2 y las conexiones guardadas de Form3.</summary>
+''' <summary>La instalación desde Form2 y las conexiones guardadas de Form3.</summary>
 Public Class InstalacionTests
 
     <Fact>

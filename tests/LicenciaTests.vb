@@ -1,4 +1,4 @@
-''' <summary>J8: Form4 muestra que no hay licencia y la validación termina rechazada.</summary>
+''' <summary>Form4 muestra que no hay licencia y la validación termina rechazada.</summary>
 Public Class LicenciaTests
 
     <Fact>

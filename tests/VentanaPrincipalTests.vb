@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>J4, J5 y J7: Form5 con la licencia rechazada, y detrás de Activar la subida y el filtro.</summary>
+''' <summary>Form5 con la licencia rechazada, y detrás de Activar la subida y el filtro.</summary>
 Public Class VentanaPrincipalTests
 
     Private Const Facturas As String = "FROM EMPRESA.SAFACT F WHERE F.TipoFac IN ('A','B') AND EXISTS
