@@ -6,7 +6,7 @@ Imports System.Net
 Public Class Form5
     Private IDMAX As Integer
 
-    Private Sub Form4_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub Form5_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         'Cultura Española del Idioma
         Application.CurrentCulture = New CultureInfo("es-ES")
@@ -407,7 +407,7 @@ Public Class Form5
         Form2.Close()
     End Sub
 
-    Private Sub Form4_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
+    Private Sub Form5_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
         Form1.Close()
     End Sub
 
@@ -416,7 +416,7 @@ Public Class Form5
         Form4.Close()
     End Sub
 
-    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Btn1.Click
+    Private Sub Btn1_Click(sender As Object, e As EventArgs) Handles Btn1.Click
         Desbloquear()
         Panel1.Visible = False
         Panel1.Refresh()
@@ -426,7 +426,7 @@ Public Class Form5
     ''' <summary>
     ''' Btn2 is shown after errors. It only unlocks the form, without reloading the grid.
     ''' </summary>
-    Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Btn2.Click
+    Private Sub Btn2_Click(sender As Object, e As EventArgs) Handles Btn2.Click
         Desbloquear()
         Panel1.Visible = False
     End Sub
