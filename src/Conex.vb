@@ -323,20 +323,20 @@ MERGE DMXPARAM
     ''' </summary>
     Public Function MostrarConexiones() As DataTable
         Try
-            Dim consoleOutput As String = String.Empty
+            Dim contenido As String = String.Empty
 
             Dim filas As String()
             Dim table As New DataTable
 
             If System.IO.File.Exists(Dir_ConexApp) Then
-                consoleOutput = IO.File.ReadAllText(Dir_ConexApp)
+                contenido = IO.File.ReadAllText(Dir_ConexApp)
             Else
                 Return Nothing
             End If
 
             ' Cells are split on "|" and rows on the platform newline, so an encrypted value must
             ' never contain either.
-            filas = consoleOutput.Split(New String() {Environment.NewLine}, StringSplitOptions.None)
+            filas = contenido.Split(New String() {Environment.NewLine}, StringSplitOptions.None)
 
             'Cargo el encabezado con nombres de columna
             For celda As Integer = 0 To filas(0).Split("|").Length - 1
@@ -353,7 +353,7 @@ MERGE DMXPARAM
                     If celda <= table.Columns.Count - 1 Then
                         dr(celda) = Encriptacion.Desencriptar(filas(fila).Split("|")(celda))
                     Else
-                        Throw New Exception("El número de columnas en fila " & fila + 0 & "es mayor que la cantidad de columnas en el encabezado.")
+                        Throw New Exception("El número de columnas en fila " & fila & "es mayor que la cantidad de columnas en el encabezado.")
                     End If
                 Next
                 table.Rows.Add(dr)
@@ -767,9 +767,7 @@ MERGE DMXPARAM
                     Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader()
                     ' The server must already hold an FTPMALL database. Otherwise ConxSQL and the
                     ' saved setting are cleared to Nothing.
-                    If dr.Read() Then
-                        Cadena_F = Cadena_F
-                    Else
+                    If Not dr.Read() Then
                         Cadena_F = Nothing
                     End If
                     cnnTest.Close()
