@@ -213,8 +213,8 @@ Public Class Form5
                 Dim fecha As String = FilaDVG.Cells("FECHA").Value.ToString
                 Dim DIA As String = FilaDVG.Cells(3).Value.ToString
                 Dim TotalArticulos As String = Replace(FilaDVG.Cells("TotalArticulos").Value.ToString, ",", ".")
-                Dim TotalTransVentas As String = Replace(Format(FilaDVG.Cells("TotalTransVentas").Value, "").ToString, ",", ".")
-                Dim Tipo_de_Cambio As String = Replace(Format(FilaDVG.Cells("TASA").Value, "").ToString, ",", ".")
+                Dim TotalTransVentas As String = Replace(Format(FilaDVG.Cells("TotalTransVentas").Value, ""), ",", ".")
+                Dim Tipo_de_Cambio As String = Replace(Format(FilaDVG.Cells("TASA").Value, ""), ",", ".")
                 Dim TotalBruto As String = Replace(FilaDVG.Cells("TOTALBRUTO").Value.ToString, ",", ".")
                 Dim TotalImpuesto As String = Replace(FilaDVG.Cells("TOTALIMPUESTOS").Value.ToString, ",", ".")
                 Dim total As String = Replace(FilaDVG.Cells("TOTALNETO").Value.ToString, ",", ".")
@@ -325,7 +325,7 @@ Public Class Form5
 
         Try
             Progresbar.Value = 5
-            porcientoBar = CLng(Progresbar.Value * 100 / Progresbar.Maximum)
+            porcientoBar = Progresbar.Value * 100 / Progresbar.Maximum
             Texto2.Text = porcientoBar & "%  Completado"
             Texto1.Text = "Comprobando conexión FTP"
 
@@ -336,7 +336,7 @@ Public Class Form5
             End If
 
             Progresbar.Value = 10
-            porcientoBar = CLng(Progresbar.Value * 100 / Progresbar.Maximum)
+            porcientoBar = Progresbar.Value * 100 / Progresbar.Maximum
             Texto2.Text = porcientoBar & "%  Completado"
             Texto1.Text = "Creando Carpeta FTP"
             Texto2.Refresh()
@@ -345,7 +345,7 @@ Public Class Form5
             'Empezamos la subida del archivo
             Dim RequestFTP As FtpWebRequest = WebRequest.Create(FTP_RUTA)
             Progresbar.Value = 20
-            porcientoBar = CLng(Progresbar.Value * 100 / Progresbar.Maximum)
+            porcientoBar = Progresbar.Value * 100 / Progresbar.Maximum
             Texto2.Text = porcientoBar & "%  Completado"
             Texto1.Text = "Certificando credenciales en servidor"
             Texto2.Refresh()
@@ -353,7 +353,7 @@ Public Class Form5
             'Establecemos las credentiales de la cuenta porque la mayoria de servidores FTP no son anonimos
             RequestFTP.Credentials = New NetworkCredential(FTP_USER, FTP_PASS)
             Progresbar.Value = 30
-            porcientoBar = CLng(Progresbar.Value * 100 / Progresbar.Maximum)
+            porcientoBar = Progresbar.Value * 100 / Progresbar.Maximum
             Texto2.Text = porcientoBar & "%  Completado"
             Texto1.Text = "Revisando Metodo"
             Texto2.Refresh()
@@ -361,7 +361,7 @@ Public Class Form5
             'Establecemos el método de conexión
             RequestFTP.Method = "STOR"
             Progresbar.Value = 50
-            porcientoBar = CLng(Progresbar.Value * 100 / Progresbar.Maximum)
+            porcientoBar = Progresbar.Value * 100 / Progresbar.Maximum
             Texto2.Text = porcientoBar & "%  Completado"
             Texto1.Text = "Abriendo archivo binario en ruta"
             Texto2.Refresh()
@@ -369,7 +369,7 @@ Public Class Form5
             'Leemos el archivo a subir
             Dim archivo() As Byte = File.ReadAllBytes(RutaTXT)
             Progresbar.Value = 60
-            porcientoBar = CLng(Progresbar.Value * 100 / Progresbar.Maximum)
+            porcientoBar = Progresbar.Value * 100 / Progresbar.Maximum
             Texto2.Text = porcientoBar & "%  Completado"
             Texto1.Text = "Cargando datos en servidor FTP"
             Texto2.Refresh()
@@ -378,14 +378,14 @@ Public Class Form5
             ' fail on this line.
             Using Request As Stream = RequestFTP.GetRequestStream
                 Progresbar.Value = 80
-                porcientoBar = CLng(Progresbar.Value * 100 / Progresbar.Maximum)
+                porcientoBar = Progresbar.Value * 100 / Progresbar.Maximum
                 Texto2.Text = porcientoBar & "%  Completado"
                 Texto1.Text = "Escribiendo en archivo FTP"
                 Texto2.Refresh()
                 Texto1.Refresh()
                 Request.Write(archivo, 0, archivo.Length)
                 Progresbar.Value = 100
-                porcientoBar = CLng(Progresbar.Value * 100 / Progresbar.Maximum)
+                porcientoBar = Progresbar.Value * 100 / Progresbar.Maximum
                 Texto2.Text = porcientoBar & "%  Completado"
                 Texto1.Text = "Cerrando archivo FTP en servidor"
                 Texto2.Refresh()

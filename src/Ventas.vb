@@ -76,7 +76,7 @@ ORDER BY UltFechaE")
                 Using dt As New DataTable
                     Using SDA As New SqlDataAdapter(cmd)
                         SDA.Fill(dt)
-                        Return (dt)
+                        Return dt
                     End Using
                 End Using
             Else
